@@ -300,6 +300,20 @@ Partial Public Class clsPiezo
 
 #End Region
 
+#Region "Private Methods"
+
+    ''' <summary>
+    ''' Puts the command line into CommandBuffer as ASCII, ended by a carriage return when
+    ''' appendReturn is True, and writes it to the device.
+    ''' </summary>
+    Private Sub SendPiezoCommand(ByVal cmdString As String, ByVal appendReturn As Boolean)
+        If appendReturn Then cmdString &= vbCr
+        CommandBuffer = System.Text.Encoding.ASCII.GetBytes(cmdString)
+        WriteBytes(CommandBuffer)
+    End Sub
+
+#End Region
+
 
 #End Region
 
