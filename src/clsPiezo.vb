@@ -106,7 +106,7 @@ Partial Public Class clsPiezo
     Public Sub SetMicrocapSensorMapping(ByVal fullscaleDistance As Double, ByVal lowerLimit As Double, ByVal upperLimit As Double)
         Try
             Dim cmdString As String
-            cmdString = Cmd.MicrocapSensorMapping & " " & CStr(lowerLimit) & " " & CStr(upperLimit)
+            cmdString = Cmd.MicrocapSensorMapping & " " & CStr(fullscaleDistance) & " " & CStr(lowerLimit) & " " & CStr(upperLimit)
             SendPiezoCommand(cmdString, True)
         Catch ex As Exception
             MsgBox(ex.Message & Chr(13) & Chr(10) & ex.StackTrace)

@@ -46,7 +46,7 @@ Public Class PiezoTests
     <InlineData("SetNotchFrequency", "1000.5 50", "Na 1000.5 50\r")>
     <InlineData("SetPiezoCommandLimits", "-10 150", "Se -10 150\r")>
     <InlineData("GetPiezoCommandLimits", "", "Se\r")>
-    <InlineData("SetMicrocapSensorMapping", "100 -5 105", "Te -5 105\r")>
+    <InlineData("SetMicrocapSensorMapping", "100 -5 105", "Te 100 -5 105\r")>
     <InlineData("GetMicrocapSensorMapping", "", "Te\r")>
     <InlineData("SetEncoderPolarity", "1", "Er 1\r")>
     <InlineData("GetEncoderPolarity", "", "Er\r")>
