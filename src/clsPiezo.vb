@@ -2,13 +2,13 @@ Option Explicit On
 
 Imports System.Runtime.InteropServices
 
+''' <summary>
+''' Wraps the stage's text command set on top of the FTDI USB link. Each public method builds
+''' one command line and passes it to SendPiezoCommand.
+''' </summary>
 Partial Public Class clsPiezo
     Inherits FTDIUSBDevice
 
-    ''' <summary>
-    ''' Wraps the stage's text command set on top of the FTDI USB link. Each public method builds
-    ''' one command line and passes it to SendPiezoCommand.
-    ''' </summary>
     Private clsFrmMain As frmMain
     Public CommandBuffer As Byte()
 
